@@ -9,6 +9,18 @@ Partial Public Class DataGridViewControl
 
 #Region "Properties"
     ''' <summary>
+    ''' With AutoInsert set, Down on the last row, or Tab from the last column while editing it,
+    ''' adds a new row.
+    ''' </summary>
+    Public Property AutoInsert As Boolean
+        Get
+            Return Me.m_autoInsert
+        End Get
+        Set(Value As Boolean)
+            Me.m_autoInsert = Value
+        End Set
+    End Property
+    ''' <summary>
     ''' Specifies the background color for each row.
     ''' However the updating of the color, may not occur immediately if the control is too busy or if "Main.SuspendLayout" is called, wait for the next "ResumeLayout" and a "Form.Update"
     ''' </summary>

@@ -128,9 +128,12 @@ Partial Public Class DataGridViewControl
                     ' Svuota la cache.
                     m_rowCache.Clear()
                 Else
-                    If DataTable.Rows.Count - 1 > row Then
+                    If DataTable.Rows.Count > row Then
                         DataTable.Rows.RemoveAt(row)
                     End If
+
+                    ' Svuota la cache.
+                    m_rowCache.Clear()
                 End If
             Catch ex As Exception
                 m_logger.Error(ex)
@@ -347,7 +350,7 @@ Partial Public Class DataGridViewControl
                         columnIndex = CInt(column) - 1
                     Else
                         ' Ricerca l'indice della colonna specificata.
-                        columnIndex = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.ColumnName = column)
+                        columnIndex = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = column)
                     End If
 
                     ' Controlla se l'indice della colonna esiste.
@@ -449,7 +452,7 @@ Partial Public Class DataGridViewControl
         Try
             ' Calcola l'indice della colonna.
             If index.GetType() Is GetType(String) Then
-                retValue = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.ColumnName = index)
+                retValue = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = index)
             Else
                 retValue = index - 1
             End If
@@ -484,7 +487,7 @@ Partial Public Class DataGridViewControl
         Try
             ' Calcola l'indice della colonna.
             If columnIndex.GetType() Is GetType(String) Then
-                retValue = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.ColumnName = columnIndex)
+                retValue = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = columnIndex)
             Else
                 retValue = columnIndex - 1
             End If

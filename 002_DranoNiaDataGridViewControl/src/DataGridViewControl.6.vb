@@ -16,7 +16,9 @@ Partial Public Class DataGridViewControl
                 If Not fieldNum <= m_columns.Count - 1 Then
                     tmpField = tmpFields(fieldNum)
 
-                    ColumnAdd("", "", -1, 4, True, 1, 4, -1, 0, Integer.MaxValue)
+                    ' ColumnAdd refuses columns once a recordset is set, so the column for this
+                    ' field is made here with ColumnAdd's defaults.
+                    m_columns.Add(New DataGridViewControlColumn(Me, m_columns.Count, "", "", -1, DataGridViewControlColumn.ALIGNMENT.DEFAULT, True, DataGridViewControlColumn.TYPE.TEXT, DataGridViewControlColumn.ALIGNMENT.DEFAULT, -1, DataGridViewControlColumn.SORT_TYPE.TEXT, m_columns.Count))
                     tmpInfoColumn = m_columns(m_columns.Count - 1)
                     ' Boolean fields become centred check box columns.
                     If (m_recordsetType = RecordsetType.DAO AndAlso tmpField.Type = DAO.DataTypeEnum.dbBoolean) Or

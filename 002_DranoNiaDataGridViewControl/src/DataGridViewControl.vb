@@ -34,61 +34,53 @@ Partial Public Class DataGridViewControl
     ''' These events make up the COM source interface identified by EVENTSID. Renaming one or
     ''' changing its parameters breaks COM hosts that already handle it.
     ''' </summary>
-    Public Event AfterAddNew(ByVal Row As DataGridViewControlRow)
-    Public Event AfterCellClick(ByVal Row As DataGridViewControlRow, _
-                                ByVal ColumnName As String, ByVal SourceRowIndex As Integer)
-    Public Event AfterCellEdit(ByVal Row As DataGridViewControlRow, _
-                               ByVal Value As Object, _
-                               ByVal ColumnName As String, _
-                               ByVal SourceRowIndex As Integer, _
-                               ByVal NewValue As Object)
-    Public Event AfterColumnDragDrop(ByVal ColumnName As String, ByVal OldPosition As Integer, ByVal NewPosition As Integer)
-    Public Event AfterDelete()
-    Public Event AfterSort()
-    Public Event AfterUpdate(ByVal Row As DataGridViewControlRow, ByVal SourceRowIndex As Integer)
+    Public Event AfterAddNew As AfterAddNewEventHandler
+    Public Event AfterCellClick As AfterCellClickEventHandler
+    Public Event AfterCellEdit As AfterCellEditEventHandler
+    Public Event AfterColumnDragDrop As AfterColumnDragDropEventHandler
+    Public Event AfterDelete As AfterDeleteEventHandler
+    Public Event AfterSort As AfterSortEventHandler
+    Public Event AfterUpdate As AfterUpdateEventHandler
     ''' <summary>
     ''' Cancel is ByRef, so a value a handler assigns to it is written back into the raiser's
     ''' variable.
     ''' </summary>
-    Public Event BeforeDelete(ByVal Row As DataGridViewControlRow, ByRef Cancel As Boolean)
-    Public Event CancelAddNew()
-    Public Event CellClick(ByVal Row As DataGridViewControlRow, _
-                           ByVal ColumnName As String, ByVal SourceRowIndex As Integer)
-    Public Event CellDblClick(ByVal Row As DataGridViewControlRow, _
-                              ByVal ColumnName As String, ByVal SourceRowIndex As Integer)
+    Public Event BeforeDelete As BeforeDeleteEventHandler
+    Public Event CancelAddNew As CancelAddNewEventHandler
+    Public Event CellClick As CellClickEventHandler
+    Public Event CellDblClick As CellDblClickEventHandler
     ''' <summary>
     ''' Click, KeyDown, KeyUp, MouseMove and Scroll hide the UserControl events of the same name.
     ''' Code that holds this control as a Control subscribes to the inherited event, not to these.
     ''' </summary>
-    Public Event Click()
-    Public Event ColumnClick(ByVal ColumnName As String)
-    Public Event ColumnDblClick(ByVal ColumnName As String)
-    Public Event ColumnResized(ByVal ColumnName As String, ByVal NewWidth As Integer)
-    Public Event DblClick()
-    Public Event DeleteProgress(ByVal cancel As DataGridViewControlCancelEventArgs, _
-                                ByVal index As Integer, ByVal total As Integer)
-    Public Event ErrorAddNew(ByVal ErrNum As Integer, ByVal ErrDescr As String)
-    Public Event ErrorCopyRow(ByVal ErrNumber As Integer, ByVal ErrDescription As String)
-    Public Event ErrorDelete(ByVal ErrNumber As Integer, ByVal ErrDescription As String)
-    Public Event ErrorEdit(ByVal ErrNumber As Integer, ByVal ErrDescription As String)
-    Public Event ErrorSort(ByVal ErrNumber As Integer, ByVal ErrDescription As String)
-    Public Event ErrorUpdate(ByVal ErrNumber As Integer, ByVal ErrDescription As String)
-    Public Event KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
-    Public Event KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Public Event Click As ClickEventHandler
+    Public Event ColumnClick As ColumnClickEventHandler
+    Public Event ColumnDblClick As ColumnDblClickEventHandler
+    Public Event ColumnResized As ColumnResizedEventHandler
+    Public Event DblClick As DblClickEventHandler
+    Public Event DeleteProgress As DeleteProgressEventHandler
+    Public Event ErrorAddNew As ErrorAddNewEventHandler
+    Public Event ErrorCopyRow As ErrorCopyRowEventHandler
+    Public Event ErrorDelete As ErrorDeleteEventHandler
+    Public Event ErrorEdit As ErrorEditEventHandler
+    Public Event ErrorSort As ErrorSortEventHandler
+    Public Event ErrorUpdate As ErrorUpdateEventHandler
+    Public Event KeyDown As KeyDownEventHandler
+    Public Event KeyUp As KeyUpEventHandler
     ''' <summary>
-    ''' Unlike the inherited MouseMove, this passes only the X and Y coordinates, not
-    ''' MouseEventArgs.
+    ''' Unlike the inherited MouseMove, this passes the VBA button and shift masks and the X and
+    ''' Y coordinates, not MouseEventArgs.
     ''' </summary>
-    Public Event MouseMove(ByVal X As Integer, ByVal Y As Integer)
-    Public Event OLEDragDrop(ByVal Data As Object, ByVal Rows() As DataGridViewControlRow, ByVal ColumnName As String)
-    Public Event OnCheckBoxChange(ByVal state As Boolean, ByVal Row As DataGridViewControlRow)
-    Public Event OnMouseMove(ByVal Row As DataGridViewControlRow, ByVal ColumnName As String)
-    Public Event OnScrollBarMove(ByVal pos As Integer)
-    Public Event RowChange(ByVal OldRow As DataGridViewControlRow, ByVal NewRow As DataGridViewControlRow)
-    Public Event RowLoaded(ByVal Row As DataGridViewControlRow)
-    Public Event Scroll(ByVal Row As DataGridViewControlRow)
-    Public Event StartAddNew()
-    Public Event StartColumnSizing(ByVal ColumnName As String)
+    Public Event MouseMove As MouseMoveEventHandler
+    Public Event OLEDragDrop As OLEDragDropEventHandler
+    Public Event OnCheckBoxChange As OnCheckBoxChangeEventHandler
+    Public Event OnMouseMove As OnMouseMoveEventHandler
+    Public Event OnScrollBarMove As OnScrollBarMoveEventHandler
+    Public Event RowChange As RowChangeEventHandler
+    Public Event RowLoaded As RowLoadedEventHandler
+    Public Event Scroll As ScrollEventHandler
+    Public Event StartAddNew As StartAddNewEventHandler
+    Public Event StartColumnSizing As StartColumnSizingEventHandler
 
 #End Region
 
@@ -268,9 +260,9 @@ Partial Public Class DataGridViewControl
         '
         Me.dgvMain.AllowDrop = True
         Me.dgvMain.AllowUserToAddRows = False
-        Me.dgvMain.AllowUserToDeleteRows = False
+        Me.dgvMain.AllowUserToDeleteRows = True
         Me.dgvMain.AllowUserToOrderColumns = True
-        Me.dgvMain.AllowUserToResizeColumns = False
+        Me.dgvMain.AllowUserToResizeColumns = True
         Me.dgvMain.AllowUserToResizeRows = False
         DataGridViewCellStyle7.BackColor = System.Drawing.Color.White
         Me.dgvMain.AlternatingRowsDefaultCellStyle = DataGridViewCellStyle7

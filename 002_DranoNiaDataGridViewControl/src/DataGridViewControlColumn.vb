@@ -152,7 +152,7 @@ Public Class DataGridViewControlColumn
                 newColumn.ReadOnly = [ReadOnly]
                 newColumn.Visible = Visible
                 ' Width holds twips, so it is converted to pixels again for the new column. A
-                ' value of -1 is passed through as it stands.
+                ' value of -1 gives the default column width.
                 newColumn.Width = GlobalFunctions.TwipsToPixel(Width, m_parent)
 
                 ' Inserting at the old column's index pushes the old column one place right,

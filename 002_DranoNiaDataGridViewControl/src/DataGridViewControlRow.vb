@@ -97,7 +97,7 @@ Public Class DataGridViewControlRow
         End Set
     End Property
 
-    Public Property CellFontName(ByVal vKey As Object) As Boolean
+    Public Property CellFontName(ByVal vKey As Object) As String
         Get
             Dim currSF As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
@@ -110,10 +110,10 @@ Public Class DataGridViewControlRow
                 currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
                 Return currSF.Name
             Else
-                Return False
+                Return String.Empty
             End If
         End Get
-        Set(value As Boolean)
+        Set(value As String)
             Dim currSF As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then

@@ -1,0 +1,46 @@
+Public Class DataGridViewControlRowTests
+
+    Private Shared Function MakeGrid() As DataGridView
+        Dim grid As New DataGridView()
+        grid.Columns.Add("NAME", "Name")
+        grid.Columns.Add("CITY", "City")
+        grid.Rows.Add()
+        Return grid
+    End Function
+
+    <Fact>
+    Public Sub CellTextReadsAndWritesTheDataByNameOrNumber()
+        Using grid As DataGridView = MakeGrid()
+            Dim data As New List(Of Object) From {"Ann", "Rome"}
+            Dim row As New DataGridViewControlRow(grid.Rows(0), data)
+
+            Assert.Equal("Rome", row.CellText("CITY"))
+            Assert.Equal("Ann", row.CellText(1))
+            Assert.Equal(String.Empty, row.CellText("ZIP"))
+
+            row.CellText("CITY") = "Oslo"
+            row.CellText("ZIP") = "ignored"
+            Assert.Equal({"Ann", "Oslo"}, data)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CellStylesReachTheCell()
+        Using grid As DataGridView = MakeGrid()
+            Dim row As New DataGridViewControlRow(grid.Rows(0), New List(Of Object) From {"Ann", "Rome"})
+            Dim otherFamily As String = FontFamily.GenericMonospace.Name
+
+            row.CellBold("NAME") = True
+            row.CellFontName(2) = otherFamily
+            row.CellForeColor("CITY") = &HFF
+
+            Assert.True(grid.Rows(0).Cells(0).Style.Font.Bold)
+            Assert.False(grid.Rows(0).Cells(1).Style.Font.Bold)
+            Assert.Equal(otherFamily, grid.Rows(0).Cells(1).Style.Font.Name)
+            Assert.Equal(otherFamily, row.CellFontName("CITY"))
+            Assert.Equal(String.Empty, row.CellFontName("ZIP"))
+            Assert.Equal(Color.Red.ToArgb(), grid.Rows(0).Cells(1).Style.ForeColor.ToArgb())
+        End Using
+    End Sub
+
+End Class
