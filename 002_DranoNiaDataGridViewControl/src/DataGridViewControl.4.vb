@@ -397,16 +397,9 @@ Partial Public Class DataGridViewControl
         Try
             ' Does nothing unless a row is pending from AddNew.
             If m_newRowMode Then
-                If m_dataMode = Mode.Recordset Then
-                    m_recordset.Delete()
-                ElseIf m_dataMode = Mode.List Then
-                    ' RejectChanges discards everything since the last AcceptChanges. AddItem
-                    ' accepts its rows, so those survive.
-                    DataTable.RejectChanges()
-                End If
-
-                ' AddNew always appends, so the pending row is the last grid row.
-                dgvMain.Rows.Remove(dgvMain.Rows(dgvMain.Rows.Count - 1))
+                ' AddNew always appends, so the pending row is the last grid row. DeleteRowEx
+                ' removes it from the grid and from the recordset or DataTable, and clears the cache.
+                DeleteRowEx(dgvMain.Rows.Count - 1)
                 m_newRowMode = False
                 ' Restores the edit mode that AddNew switched to EditOnEnter.
                 dgvMain.EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
@@ -465,6 +458,8 @@ Partial Public Class DataGridViewControl
                 rowIndex = dgvMain.Rows.Count
             Else
                 rowIndex = index - 1
+                ' The rows after the inserted one move down, so their cached values are stale.
+                m_rowCache.Clear()
             End If
 
             newRow = DataTable.NewRow()
@@ -589,9 +584,13 @@ Partial Public Class DataGridViewControl
                     dgvFooter.Columns.RemoveAt(0)
                 End While
                 m_columns.Clear()
+                m_dataTable = Nothing
+                ' As in the DataMode setter, the check box column is made first again.
+                Me.CheckBoxes = Me.CheckBoxes
             End If
 
-            If m_dataTable IsNot Nothing Then m_dataTable = Nothing
+            ' Without removeColumns the table keeps its columns and loses only its rows.
+            If m_dataTable IsNot Nothing Then m_dataTable.Rows.Clear()
         Catch ex As Exception
             m_logger.Error(ex)
         End Try
@@ -642,6 +641,7 @@ Partial Public Class DataGridViewControl
             If m_columns(column - 1).HeaderColumn IsNot Nothing Then dgvMain.Columns.Remove(m_columns(column - 1).HeaderColumn)
             If m_columns(column - 1).FooterColumn IsNot Nothing Then dgvFooter.Columns.Remove(m_columns(column - 1).FooterColumn)
             m_columns.RemoveAt(column - 1)
+            m_rowCache.Clear()
         Catch ex As Exception
             m_logger.Error(ex)
         End Try

@@ -181,6 +181,8 @@ Partial Public Class DataGridViewControl
                 End If
             End If
 
+            ' The row is read again from its data, not from the row cache.
+            Me.m_rowCache.Remove(rowIndex)
             Me.dgvMain.InvalidateRow(rowIndex)
 
         Catch ex As Exception

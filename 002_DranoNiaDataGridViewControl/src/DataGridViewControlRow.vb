@@ -14,11 +14,15 @@ Public Class DataGridViewControlRow
 
     Private m_currentRow As DataGridViewRow = Nothing
     ''' <summary>
-    ''' Used late-bound: whatever is passed in must support a default indexer and ToArray. Its
-    ''' positions are the cell indexes returned by GetCellIndex.
+    ''' Used late-bound: whatever is passed in must support a default indexer and, unless it is a
+    ''' DataRow, ToArray. Its positions are the cell indexes returned by GetCellIndex plus m_offset.
     ''' </summary>
     Private m_data As Object = Nothing
     Private m_key As String = String.Empty
+    ''' <summary>
+    ''' 1 for a DataRow of the list's table, whose column 0 is STP_Key; 0 for the row cache's list.
+    ''' </summary>
+    Private m_offset As Integer = 0
 
 
     '=========================================================================================
@@ -29,6 +33,7 @@ Public Class DataGridViewControlRow
         m_currentRow = currentRow
         m_data = currentData
         m_key = key
+        m_offset = If(TypeOf currentData Is DataRow, 1, 0)
     End Sub
 
     ''' <summary>
@@ -165,14 +170,14 @@ Public Class DataGridViewControlRow
                 ' The image number shares the data slot with the cell's text, so setting one
                 ' overwrites the other. CInt throws if that slot holds non-numeric text. An
                 ' unknown key returns -1.
-                Return CInt(MyClass.Data(GetCellIndex(vKey)))
+                Return CInt(MyClass.Data(GetCellIndex(vKey) + m_offset))
             Else
                 Return -1
             End If
         End Get
         Set(value As Integer)
             If Not GetCellIndex(vKey) = -1 Then
-                MyClass.Data(GetCellIndex(vKey)) = value
+                MyClass.Data(GetCellIndex(vKey) + m_offset) = value
             End If
         End Set
     End Property
@@ -244,14 +249,14 @@ Public Class DataGridViewControlRow
             ' An unknown name or key 0 reads as an empty string, and writes to such a key are
             ' ignored.
             If Not GetCellIndex(vKey) = -1 Then
-                Return MyClass.Data(GetCellIndex(vKey))
+                Return MyClass.Data(GetCellIndex(vKey) + m_offset)
             Else
                 Return String.Empty
             End If
         End Get
         Set(value As Object)
             If Not GetCellIndex(vKey) = -1 Then
-                MyClass.Data(GetCellIndex(vKey)) = value
+                MyClass.Data(GetCellIndex(vKey) + m_offset) = value
             End If
         End Set
     End Property
@@ -259,29 +264,28 @@ Public Class DataGridViewControlRow
     Public Property Checked() As Boolean
         Get
             If Not GetCellIndex("STP_Selected") = -1 Then
-                ' The checked value sits in the data slot one past the STP_Selected column's cell
-                ' index, while CellText uses the cell index itself. If the grid has no such
-                ' column, reads give False and writes are dropped.
-                Return CBool(MyClass.Data(GetCellIndex("STP_Selected") + 1))
+                ' The checked value is the STP_Selected column's cell, found as CellText finds
+                ' it. If the grid has no such column, reads give False and writes are dropped.
+                Return CBool(MyClass.Data(GetCellIndex("STP_Selected") + m_offset))
             Else
                 Return False
             End If
         End Get
         Set(value As Boolean)
             If Not GetCellIndex("STP_Selected") = -1 Then
-                MyClass.Data(GetCellIndex("STP_Selected") + 1) = value
+                MyClass.Data(GetCellIndex("STP_Selected") + m_offset) = value
             End If
         End Set
     End Property
 
     ''' <summary>
-    ''' With no index, the whole collection is returned through ToArray. With an index, it goes
-    ''' straight to m_data's indexer and is not shifted by one like the cell keys.
+    ''' With no index, the whole collection is returned through ToArray, or a DataRow's ItemArray.
+    ''' With an index, it goes straight to m_data's indexer and is not shifted like the cell keys.
     ''' </summary>
     Public Property [Data](Optional index As Object = Nothing) As Object
         Get
             If index Is Nothing Then
-                Return MyClass.m_data.ToArray()
+                Return If(TypeOf MyClass.m_data Is DataRow, MyClass.m_data.ItemArray, MyClass.m_data.ToArray())
             Else
                 Return MyClass.m_data(index)
             End If

@@ -25,6 +25,29 @@ Public Class DataGridViewControlRowTests
     End Sub
 
     <Fact>
+    Public Sub CellTextAndCheckedSkipTheKeyOfAListTableRow()
+        Using grid As New DataGridView(), table As New DataTable()
+            grid.Columns.Add("STP_Selected", "")
+            grid.Columns.Add("NAME", "Name")
+            grid.Rows.Add()
+            table.Columns.Add("STP_Key")
+            table.Columns.Add("STP_Selected", GetType(Boolean))
+            table.Columns.Add("NAME")
+            table.Rows.Add("K1", True, "Ann")
+            Dim row As New DataGridViewControlRow(grid.Rows(0), table.Rows(0), "K1")
+
+            Assert.Equal("Ann", row.CellText("NAME"))
+            Assert.Equal(True, row.CellText(1))
+            Assert.True(row.Checked)
+            Assert.Equal({"K1", True, "Ann"}, row.Data())
+
+            row.CellText(2) = "Bea"
+            row.Checked = False
+            Assert.Equal({"K1", False, "Bea"}, table.Rows(0).ItemArray)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CellStylesReachTheCell()
         Using grid As DataGridView = MakeGrid()
             Dim row As New DataGridViewControlRow(grid.Rows(0), New List(Of Object) From {"Ann", "Rome"})
