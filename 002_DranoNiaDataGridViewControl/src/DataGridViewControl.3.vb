@@ -21,6 +21,28 @@ Partial Public Class DataGridViewControl
         End Set
     End Property
     ''' <summary>
+    ''' With AutoSort set, a click on a column header sorts by that column.
+    ''' </summary>
+    Public Property AutoSort As Boolean
+        Get
+            Return Me.m_autoSort
+        End Get
+        Set(Value As Boolean)
+            Me.m_autoSort = Value
+        End Set
+    End Property
+    ''' <summary>
+    ''' With AutoSortMultipleColumns set, a header click keeps the sort of the other columns.
+    ''' </summary>
+    Public Property AutoSortMultipleColumns As Boolean
+        Get
+            Return Me.m_autoSortMultipleColumns
+        End Get
+        Set(Value As Boolean)
+            Me.m_autoSortMultipleColumns = Value
+        End Set
+    End Property
+    ''' <summary>
     ''' Specifies the background color for each row.
     ''' However the updating of the color, may not occur immediately if the control is too busy or if "Main.SuspendLayout" is called, wait for the next "ResumeLayout" and a "Form.Update"
     ''' </summary>

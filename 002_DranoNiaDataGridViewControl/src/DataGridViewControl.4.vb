@@ -154,10 +154,11 @@ Partial Public Class DataGridViewControl
                     m_recordset = If(CreateClone, value.Clone(), value)
                     ' For DAO, RecordCount is only complete after moving to the last record.
                     ' MoveFirst then puts the cursor back at the start before columns are built.
-                    ' On an empty recordset the move raises, the error is logged and
-                    ' GenerateColumns does not run.
-                    m_recordset.MoveLast()
-                    m_recordset.MoveFirst()
+                    ' An empty recordset, on which a move raises, is not moved.
+                    If m_recordset.RecordCount <> 0 Then
+                        m_recordset.MoveLast()
+                        m_recordset.MoveFirst()
+                    End If
                     GenerateColumns()
                 End If
             Catch ex As Exception

@@ -30,6 +30,7 @@ Partial Public Class DataGridViewControl
             End If
 
             ' Elimina le righe non contenute nella collezione SelectedRows.
+            Dim TotalRows As Integer = dgvMain.Rows.Count - dgvMain.SelectedRows.Count
             For index As Integer = dgvMain.Rows.Count - 1 To 0 Step -1
                 If Not dgvMain.SelectedRows.Contains(dgvMain.Rows(index)) Then
                     DeletedRows += 1
@@ -39,10 +40,9 @@ Partial Public Class DataGridViewControl
 
                     ' Evento DeleteProgressEvent.
                     If Not m_blockEvents Then
-                        ' The second argument is the count of unselected rows left after this
-                        ' removal, not a fixed total: with 10 rows and 3 selected, the first call
-                        ' passes 1 and 6.
-                        RaiseEvent DeleteProgress(DeletedRows, dgvMain.Rows.Count - dgvMain.SelectedRows.Count, Cancel)
+                        ' The second argument is the fixed total of unselected rows counted before
+                        ' the loop: with 10 rows and 3 selected, the first call passes 1 and 7.
+                        RaiseEvent DeleteProgress(DeletedRows, TotalRows, Cancel)
                     End If
                     ' A Cancel set by DeleteProgress stops after the current row, and AfterDelete
                     ' is still raised.
@@ -223,7 +223,9 @@ Partial Public Class DataGridViewControl
             Try
                 ' Calcola la colonna di partenza e l'ultima colonna visibile.
                 If column = 0 Then
-                    endColumnIndex = m_columns.Count
+                    ' Every column: table columns 1 to m_columns.Count, as column 0 holds STP_Key.
+                    column = 2
+                    endColumnIndex = m_columns.Count + 1
                 Else
                     ' A non-zero column is 1-based; after this increment the loop reads only the
                     ' DataTable column with that same number, so column 2 scans Rows(r)(2).

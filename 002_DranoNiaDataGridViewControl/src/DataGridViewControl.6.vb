@@ -72,27 +72,24 @@ Partial Public Class DataGridViewControl
                 tmpSortOrder = m_sortOrder
                 If Not String.IsNullOrEmpty(tmpSortOrder) Then
                     tmpFields = m_recordset.Fields
-                    For index As Integer = tmpFields.Count - 1 To 0 Step -1
-                        tmpField = tmpFields(index)
-                        ' Fields are replaced from the highest number down so that a short number
-                        ' never hits part of a longer one. With 12 fields, replacing "1" first
-                        ' would turn "12" into "[name]2".
-                        tmpSortOrder = Replace(tmpSortOrder, index + 1, "[" & tmpField.Name & "]")
-                        If tmpField IsNot Nothing Then
+                    ' Each number is replaced once, in a single pass, so that neither a longer
+                    ' number nor a digit in a name already put in is hit again.
+                    tmpSortOrder = System.Text.RegularExpressions.Regex.Replace(tmpSortOrder, "\d+",
+                        Function(number)
+                            tmpField = tmpFields(CInt(number.Value) - 1)
+                            Dim name As String = "[" & tmpField.Name & "]"
                             Runtime.InteropServices.Marshal.ReleaseComObject(tmpField)
                             tmpField = Nothing
-                        End If
-                    Next
+                            Return name
+                        End Function)
                 End If
             ElseIf m_dataMode = Mode.List Then
                 If m_dataTable Is Nothing Then Return String.Empty
                 tmpSortOrder = m_sortOrder
                 If Not String.IsNullOrEmpty(tmpSortOrder) Then
-                    ' List mode stops at 1 because column 0 is never shown or cached, so column n
-                    ' of the table stands for the number n.
-                    For index As Integer = DataTable.Columns.Count - 1 To 1 Step -1
-                        tmpSortOrder = Replace(tmpSortOrder, index, "[" & DataTable.Columns(index).ColumnName & "]")
-                    Next
+                    ' Column 0 of the table is never shown or cached, so column n of the table
+                    ' stands for the number n.
+                    tmpSortOrder = System.Text.RegularExpressions.Regex.Replace(tmpSortOrder, "\d+", Function(number) "[" & DataTable.Columns(CInt(number.Value)).ColumnName & "]")
                 End If
             End If
 
@@ -290,7 +287,10 @@ Partial Public Class DataGridViewControl
 
     Public Sub ReSort()
         Try
-            DoSort(String.Empty, SORT.AUTO)
+            ' Applies the current SortOrder again, as Refresh's sort step does.
+            m_rowCache.Clear()
+            SortDatabase()
+            RefreshEx()
         Catch ex As Exception
             m_logger.Error(ex)
         End Try

@@ -127,8 +127,8 @@ Partial Public Class DataGridViewControl
             Select Case m_dataMode
                 Case Mode.Recordset
                     fields = m_recordset.Fields
-                    ' The last recordset field and any column past it are never written back.
-                    If e.ColumnIndex >= fields.Count - 1 Then Exit Sub
+                    ' A column past the last recordset field is never written back.
+                    If e.ColumnIndex >= fields.Count Then Exit Sub
 
                     _item = fields(e.ColumnIndex)
 

@@ -113,8 +113,13 @@ Partial Public Class DataGridViewControl
 
     Private Sub dgvMain_UserDeletingRow(ByVal sender As Object, ByVal e As DataGridViewRowCancelEventArgs) Handles dgvMain.UserDeletingRow
         Try
-            ' DeleteRow takes a 1-based row number, so grid row 0 is passed as 1.
-            DeleteRow(e.Row.Index + 1)
+            ' The grid raises this once per selected row, in the order of SelectedRows, and moves
+            ' past the row of each cancelled call. The call for the first selected row deletes
+            ' them all, so the grid has none left to go on to; a later call, left only when the
+            ' host cancelled, deletes nothing. DeleteRow takes a 1-based row number.
+            If e.Row Is dgvMain.SelectedRows(0) Then
+                If dgvMain.SelectedRows.Count > 1 Then DeleteSelectedRows() Else DeleteRow(e.Row.Index + 1)
+            End If
             ' Cancelling stops the grid from removing the row itself, so removal is left to
             ' DeleteRow. If DeleteRow throws, this line is skipped and the grid removes the row.
             e.Cancel = True
