@@ -151,9 +151,8 @@ Partial Public Class DataGridViewControl
     ''' <value>Standard VB BorderStyle Enum</value>
     Public Property BorderStyle As System.Windows.Forms.BorderStyle
         Get
-            ' The style is read back from the border panel color, not from its Padding: any color
-            ' other than Transparent reports FixedSingle, Transparent reports None.
-            Return If(Not Me.pBorder.BackColor.Equals(Color.Transparent), System.Windows.Forms.BorderStyle.FixedSingle, System.Windows.Forms.BorderStyle.None)
+            ' The style is read back from the border panel's Padding that the setter writes.
+            Return If(Me.pBorder.Padding.All <> 0, System.Windows.Forms.BorderStyle.FixedSingle, System.Windows.Forms.BorderStyle.None)
         End Get
         Set(Value As System.Windows.Forms.BorderStyle)
             If Value = System.Windows.Forms.BorderStyle.FixedSingle Then

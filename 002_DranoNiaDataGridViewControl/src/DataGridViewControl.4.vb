@@ -187,8 +187,8 @@ Partial Public Class DataGridViewControl
                 dgvMain.ClearSelection()
                 dgvMain.CurrentCell = Nothing
                 If Not value > 0 Then Return
+                ' RowChange is raised by dgvMain_CurrentCellChanged when the cell is selected.
                 SelectNextEditableCell(value - 1, 0)
-                If Not m_blockEvents Then RaiseEvent RowChange(value)
             Catch ex As Exception
                 m_logger.Error(ex)
             End Try

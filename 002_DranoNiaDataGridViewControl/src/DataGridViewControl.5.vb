@@ -463,9 +463,9 @@ Partial Public Class DataGridViewControl
                 ' Calcola la posizione della colonna specificata.
                 retValue = m_columns(retValue).Position
 
-                ' Calcola l'offset con le colonne che precedono la colonna specificata.
+                ' Calcola l'offset con le colonne visibili che precedono la colonna specificata.
                 For Each column In m_columns
-                    If column.Position < retValue Then
+                    If column.Position < retValue AndAlso column.Visible Then
                         offset += GlobalFunctions.TwipsToPixel(column.Width, Me)
                     End If
                 Next

@@ -23,10 +23,10 @@ Partial Public Class DataGridViewControl
         Try
             ' Sizes are in twips (1440 per inch) and are converted for this control; -1 keeps the
             ' current pixel size. UpdateBounds records the new size without moving the control.
-            Me.UpdateBounds(Left, Top, If(width <> -1, GlobalFunctions.TwipsToPixel(width, Me), Me.Width), If(height <> -1, GlobalFunctions.TwipsToPixel(height, Me), Me.Height))
+            Me.UpdateBounds(Left, Top, If(width <> -1, GlobalFunctions.TwipsToPixel(width, Me), MyBase.Width), If(height <> -1, GlobalFunctions.TwipsToPixel(height, Me), MyBase.Height))
             ' SetBounds applies one pixel more in each direction than UpdateBounds recorded. Only
             ' Size is specified, so the 0, 0 location is ignored.
-            Me.SetBounds(0, 0, (If(width <> -1, GlobalFunctions.TwipsToPixel(width, Me), Me.Width)) + 1, If(height <> -1, GlobalFunctions.TwipsToPixel(height, Me), Me.Height) + 1, BoundsSpecified.Size)
+            Me.SetBounds(0, 0, (If(width <> -1, GlobalFunctions.TwipsToPixel(width, Me), MyBase.Width)) + 1, If(height <> -1, GlobalFunctions.TwipsToPixel(height, Me), MyBase.Height) + 1, BoundsSpecified.Size)
         Catch ex As Exception
             m_logger.Error(ex)
         End Try
@@ -205,11 +205,11 @@ Partial Public Class DataGridViewControl
 
         Try
             For Each oColumn As DataGridViewColumn In Me.dgvMain.Columns
-                ' Each column adds its width in twips, 1 or 0 for visibility, and its Index, e.g.
-                ' "1500;1;0|". Every entry, the last included, ends with "|". Index is the
-                ' position in the Columns collection, not the display order. With no columns an
+                ' Each column adds its width in twips, 1 or 0 for visibility, and its DisplayIndex,
+                ' e.g. "1500;1;0|". Every entry, the last included, ends with "|". DisplayIndex is
+                ' the display order, which ReadColumnWidth restores as Position. With no columns an
                 ' empty string is saved.
-                strSetting &= GlobalFunctions.PixelToTwips(oColumn.Width, Me) & ";" & If(oColumn.Visible, "1", "0") & ";" & oColumn.Index & "|"
+                strSetting &= GlobalFunctions.PixelToTwips(oColumn.Width, Me) & ";" & If(oColumn.Visible, "1", "0") & ";" & oColumn.DisplayIndex & "|"
             Next
 
             If String.IsNullOrEmpty(iniFile) Then

@@ -235,7 +235,7 @@ Partial Public Class DataGridViewControl
                 DoSort(e.ColumnIndex + 1, SORT.AUTO)
             End If
 
-            If Not m_blockEvents Then RaiseEvent ColumnClick(e.ColumnIndex + 1, GlobalFunctions.ShiftButtonsToVBA)
+            If Not m_blockEvents Then RaiseEvent ColumnClick(e.ColumnIndex + 1, GlobalFunctions.MouseButtonsToVBA(e.Button))
         Catch ex As Exception
             m_logger.Error(ex)
 
@@ -281,7 +281,7 @@ Partial Public Class DataGridViewControl
         Try
             If Not m_blockEvents AndAlso Not dgvMain.CurrentCell Is Nothing Then
                 RaiseEvent RowChange(dgvMain.CurrentCell.RowIndex + 1)
-            Else
+            ElseIf Not m_blockEvents Then
                 ' Row 0 tells the host there is no current row.
                 RaiseEvent RowChange(0)
             End If

@@ -103,7 +103,7 @@ Partial Public Class DataGridViewControl
                 ' Raised only while the left mouse button is held. The direction is 0 when the new
                 ' value is larger than the old one, and 1 otherwise, including when both are
                 ' equal.
-                If (System.Windows.Input.Mouse.LeftButton = System.Windows.Input.MouseButtonState.Pressed) Then If Not Me.m_blockEvents Then RaiseEvent OnScrollBarMove(0, dgvMain.FirstDisplayedScrollingRowIndex, If(e.NewValue - e.OldValue > 0, 0, 1), String.Empty)
+                If (System.Windows.Input.Mouse.LeftButton = System.Windows.Input.MouseButtonState.Pressed) Then If Not Me.m_blockEvents Then RaiseEvent OnScrollBarMove(1, dgvMain.FirstDisplayedScrollingRowIndex + 1, If(e.NewValue - e.OldValue > 0, 0, 1), String.Empty)
                 If Not Me.m_blockEvents Then RaiseEvent Scroll(1)
             End If
         Catch ex As Exception

@@ -190,7 +190,7 @@ Public Class DataGridViewControlColumn
 
     Public Property FooterAlign() As DataGridViewControlColumn.ALIGNMENT
         Get
-            Return ConvertAlignmentFromNET(m_currentFooterColumn.DefaultCellStyle.Alignment)
+            Return ConvertAlignmentFromNET(m_currentFooterColumn.HeaderCell.Style.Alignment)
         End Get
         Set(ByVal value As DataGridViewControlColumn.ALIGNMENT)
             If value = DataGridViewControlColumn.ALIGNMENT.DEFAULT Then
@@ -218,7 +218,7 @@ Public Class DataGridViewControlColumn
 
     Public Property HeadAlign() As DataGridViewControlColumn.ALIGNMENT
         Get
-            Return ConvertAlignmentFromNET(m_currentHeaderColumn.DefaultCellStyle.Alignment)
+            Return ConvertAlignmentFromNET(m_currentHeaderColumn.HeaderCell.Style.Alignment)
         End Get
         Set(ByVal value As DataGridViewControlColumn.ALIGNMENT)
             If value = DataGridViewControlColumn.ALIGNMENT.DEFAULT Then
