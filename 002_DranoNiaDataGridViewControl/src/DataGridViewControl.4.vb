@@ -437,7 +437,9 @@ Partial Public Class DataGridViewControl
         Dim parts As String() = Nothing
 
         Try
-            If Not DataMode = Mode.List Then
+            ' As in RowCopy, nothing is added while a row from AddNew is pending, so that row stays
+            ' the last one, where AbortAddNew removes it.
+            If Not DataMode = Mode.List OrElse m_newRowMode Then
                 Return Nothing
             End If
 
@@ -477,7 +479,7 @@ Partial Public Class DataGridViewControl
 
             m_blockEvents = True
             DataTable.Rows.InsertAt(newRow, rowIndex)
-            ' Committed here so that a later RejectChanges in AbortAddNew cannot remove this row.
+            ' Committed here so that the RejectChanges of a failed AddNew cannot remove this row.
             DataTable.AcceptChanges()
             dgvMain.Rows.Add()
             dgvMain.ClearSelection()
@@ -638,7 +640,9 @@ Partial Public Class DataGridViewControl
         Try
             If m_dataMode = Mode.Recordset Then Return
 
-            If DataTable.Columns.Contains(m_columns(column - 1).Key) Then DataTable.Columns.Remove(m_columns(column - 1).Key)
+            ' A column added with an empty key has a table column named by the DataTable, found
+            ' at its place: table column 0 holds STP_Key.
+            If DataTable.Columns.Contains(m_columns(column - 1).Key) Then DataTable.Columns.Remove(m_columns(column - 1).Key) Else DataTable.Columns.RemoveAt(column)
             If m_columns(column - 1).HeaderColumn IsNot Nothing Then dgvMain.Columns.Remove(m_columns(column - 1).HeaderColumn)
             If m_columns(column - 1).FooterColumn IsNot Nothing Then dgvFooter.Columns.Remove(m_columns(column - 1).FooterColumn)
             m_columns.RemoveAt(column - 1)

@@ -257,6 +257,7 @@ Partial Public Class DataGridViewControl
                     End If
                 Next
             Catch ex As Exception
+                m_logger.Error(ex)
             End Try
 
             ' Ritorna la posizione della riga in cui si trova l'elemento.

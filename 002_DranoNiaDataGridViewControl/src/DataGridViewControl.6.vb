@@ -309,10 +309,10 @@ Partial Public Class DataGridViewControl
             m_blockEvents = True
 
             dgvMain.RowCount = count
-
-            m_blockEvents = False
         Catch ex As Exception
             m_logger.Error(ex)
+        Finally
+            m_blockEvents = False
         End Try
     End Sub
 

@@ -121,10 +121,11 @@ Partial Public Class DataGridViewControl
                 If dgvMain.SelectedRows.Count > 1 Then DeleteSelectedRows() Else DeleteRow(e.Row.Index + 1)
             End If
             ' Cancelling stops the grid from removing the row itself, so removal is left to
-            ' DeleteRow. If DeleteRow throws, this line is skipped and the grid removes the row.
+            ' DeleteRow, also when it throws.
             e.Cancel = True
         Catch ex As Exception
             Me.m_logger.Error(ex)
+            e.Cancel = True
         End Try
     End Sub
 

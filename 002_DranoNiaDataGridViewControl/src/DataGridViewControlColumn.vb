@@ -149,7 +149,7 @@ Public Class DataGridViewControlColumn
                 newColumn.HeaderCell.Style.Alignment = ConvertAlignmentToNET(HeadAlign)
                 newColumn.Name = Key
                 newColumn.DisplayIndex = Position
-                newColumn.ReadOnly = [ReadOnly]
+                newColumn.ReadOnly = newColumn.ReadOnly OrElse [ReadOnly]
                 newColumn.Visible = Visible
                 ' Width holds twips, so it is converted to pixels again for the new column. A
                 ' value of -1 gives the default column width.
@@ -448,7 +448,7 @@ Public Class DataGridViewControlColumn
             ' Ajout de la colonne au Footer
             m_parent.dgvFooter.Columns.Insert(index, m_currentFooterColumn)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

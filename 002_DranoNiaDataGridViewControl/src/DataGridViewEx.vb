@@ -177,8 +177,11 @@ Public Class DataGridViewEx
         Try
             If EditMode = DataGridViewEditMode.EditOnEnter AndAlso keyData = Keys.Tab Then
                 If CurrentCell IsNot Nothing AndAlso CurrentCell.ColumnIndex + 1 <> Columns.Count Then
+                    Dim lastCell As DataGridViewCell = Nothing
                     ret = ProcessTabKey(Keys.Tab)
-                    While (EditMode = DataGridViewEditMode.EditOnEnter) AndAlso CurrentCell.ReadOnly
+                    ' Stops when a tab no longer moves the current cell, as after the last cell.
+                    While (EditMode = DataGridViewEditMode.EditOnEnter) AndAlso CurrentCell.ReadOnly AndAlso CurrentCell IsNot lastCell
+                        lastCell = CurrentCell
                         ret = ProcessTabKey(Keys.Tab)
                     End While
                     Return ret

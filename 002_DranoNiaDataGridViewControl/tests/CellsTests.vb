@@ -47,4 +47,47 @@ Public Class CellsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TabInEditOnEnterStopsAtTheLastReadOnlyCell()
+        Dim failure As Exception = Nothing
+        Dim current As Point = Point.Empty
+        ' A Tab that never returns would hang the test run, so it is pressed on a thread of its own.
+        Dim worker As New Threading.Thread(Sub()
+                                               Try
+                                                   Using form As New Form(), grid As New TabGrid()
+                                                       grid.Columns.Add("NAME", "Name")
+                                                       grid.Columns.Add("CITY", "City")
+                                                       grid.Columns.Add("AGE", "Age")
+                                                       grid.Columns(1).ReadOnly = True
+                                                       grid.Columns(2).ReadOnly = True
+                                                       grid.AllowUserToAddRows = False
+                                                       grid.Rows.Add()
+                                                       grid.EditMode = DataGridViewEditMode.EditOnEnter
+                                                       form.Controls.Add(grid)
+                                                       form.Show()
+                                                       grid.CurrentCell = grid.Rows(0).Cells(0)
+                                                       grid.PressTab()
+                                                       current = grid.CurrentCellAddress
+                                                   End Using
+                                               Catch ex As Exception
+                                                   failure = ex
+                                               End Try
+                                           End Sub)
+        worker.IsBackground = True
+        worker.SetApartmentState(Threading.ApartmentState.STA)
+        worker.Start()
+
+        Assert.True(worker.Join(10000), "Tab did not return")
+        Assert.Null(failure)
+        Assert.Equal(New Point(2, 0), current)
+    End Sub
+
+    Private Class TabGrid
+        Inherits DataGridViewEx
+
+        Public Sub PressTab()
+            ProcessDialogKey(Keys.Tab)
+        End Sub
+    End Class
+
 End Class
