@@ -56,8 +56,12 @@ namespace DranoNia.Logging
 			m_messages = new BlockingCollection<string>();
 			m_writeLock = new object();
 
-			// Each instance starts its own background consumer that writes queued messages.
-			Task.Run(() => ProcessMessages());
+			// Each instance starts its own background consumer that writes queued messages. The
+			// consumer holds the logger only through a weak reference, so a discarded logger is
+			// finalized, and the finalizer's CompleteAdding ends the consumer.
+			WeakReference<Logger> self = new WeakReference<Logger>(this, true);
+			BlockingCollection<string> messages = m_messages;
+			Task.Run(() => ProcessMessages(self, messages));
 		}
 
 		~Logger()
@@ -113,46 +117,51 @@ namespace DranoNia.Logging
 			return ex.Message + Environment.NewLine + ex.StackTrace;
 		}
 
-		private void ProcessMessages()
+		private static void ProcessMessages(WeakReference<Logger> self, BlockingCollection<string> messages)
 		{
 			byte[] bytes;
 			string msg = string.Empty;
+			Logger logger = null;
 
 			try
 			{
 				// Take blocks until a message arrives, and the loop ends only after CompleteAdding
 				// has been called and the queue is drained.
-				while(!m_messages.IsCompleted)
+				while(!messages.IsCompleted)
 				{
 					try
 					{
-						msg = m_messages.Take();
+						msg = messages.Take();
+
+						// The logger is held only while this message is written.
+						if(!self.TryGetTarget(out logger))
+							continue;
 
 						// Masking happens when a message is written, not when it is queued, so
 						// changing AnonymizeData also affects messages already waiting.
-						if(m_anonymizeData)
-							msg = AnonymizeMailAddresses(msg);
+						if(logger.m_anonymizeData)
+							msg = logger.AnonymizeMailAddresses(msg);
 
 						msg = "[" + DateTime.Now.ToString() + "] " + msg;
 
 						// A newline goes before each entry except the first in a new file, so
 						// entries are separated without a leading blank line.
-						if(File.Exists(m_filePath))
+						if(File.Exists(logger.m_filePath))
 							msg = Environment.NewLine + msg;
 
 						bytes = Encoding.Default.GetBytes(msg);
 
 						// Reset takes the same lock, so truncating the file never interleaves with
 						// an append.
-						lock(m_writeLock)
+						lock(logger.m_writeLock)
 						{
-							string directory = Path.GetDirectoryName(m_filePath);
+							string directory = Path.GetDirectoryName(logger.m_filePath);
 							if(!string.IsNullOrEmpty(directory) && !Directory.Exists(directory))
 								Directory.CreateDirectory(directory);
 
 							// FileShare.ReadWrite lets other processes keep the log open for
 							// reading while it is appended to.
-							using(FileStream fs = new FileStream(m_filePath, FileMode.Append, FileAccess.Write, FileShare.ReadWrite, 4096, true))
+							using(FileStream fs = new FileStream(logger.m_filePath, FileMode.Append, FileAccess.Write, FileShare.ReadWrite, 4096, true))
 							{
 								fs.Write(bytes, 0, bytes.Length);
 							}
@@ -161,6 +170,10 @@ namespace DranoNia.Logging
 
 					catch
 					{
+					}
+					finally
+					{
+						logger = null;
 					}
 				}
 			}

@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Runtime.CompilerServices;
 using System.Threading;
 using DranoNia.Logging;
 using Xunit;
@@ -112,6 +113,31 @@ namespace DranoNia.Logging.Tests
 
 			Assert.True(File.Exists(LogPath));
 			Assert.Equal(0, new FileInfo(LogPath).Length);
+		}
+
+		[Fact]
+		public void DiscardedLoggerIsFinalizedAfterWritingItsMessages()
+		{
+			WeakReference logger = LogAndDiscard("last words");
+
+			WaitForText("last words");
+			Stopwatch watch = Stopwatch.StartNew();
+			while(logger.IsAlive && watch.Elapsed < TimeSpan.FromSeconds(10))
+			{
+				GC.Collect();
+				GC.WaitForPendingFinalizers();
+				Thread.Sleep(50);
+			}
+			Assert.False(logger.IsAlive);
+		}
+
+		// The logger is made in a method of its own, so that no local of the test keeps it alive.
+		[MethodImpl(MethodImplOptions.NoInlining)]
+		private WeakReference LogAndDiscard(string message)
+		{
+			Logger logger = new Logger(LogPath, Logger.LoggingLevel.Info);
+			logger.Info(message);
+			return new WeakReference(logger);
 		}
 	}
 }
