@@ -4,11 +4,6 @@ Partial Public Class DataGridViewControl
     Inherits UserControl
 
 
-#Region "Declarations"
-
-#End Region
-
-
 #Region "Methods"
 
     ''' --------------------------------------------------------------

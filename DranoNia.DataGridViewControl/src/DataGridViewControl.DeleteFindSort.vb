@@ -5,10 +5,6 @@ Partial Public Class DataGridViewControl
     Inherits UserControl
     Implements _DataGridViewControl
 
-#Region " Private properties "
-#End Region
-#Region " Events "
-#End Region
 #Region " Delete "
     ''' <summary>
     ''' Elimina tutte le righe non selezionate.

@@ -10,12 +10,4 @@ Imports System.Windows.Controls.Primitives
 Partial Public Class DataGridViewControl
     Inherits System.Windows.Forms.UserControl
 
-#Region "Main Properties"
-
-
-#End Region
-
-#Region "Events"
-#End Region
-
 End Class

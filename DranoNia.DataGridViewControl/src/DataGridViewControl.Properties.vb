@@ -3,10 +3,6 @@ Imports DranoNia
 Partial Public Class DataGridViewControl
     Inherits System.Windows.Forms.UserControl
 
-#Region "Attributes"
-
-#End Region
-
 #Region "Properties"
     ''' <summary>
     ''' With AutoInsert set, Down on the last row, or Tab from the last column while editing it,

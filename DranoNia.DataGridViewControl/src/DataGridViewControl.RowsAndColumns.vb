@@ -7,9 +7,6 @@ Imports ADODB
 Partial Public Class DataGridViewControl
     Inherits UserControl
 
-#Region "Controls"
-#End Region
-
 #Region "Private fields"
     Private m_autoInsert As Boolean = False
     Private m_autoSort As Boolean = True
@@ -43,12 +40,6 @@ Partial Public Class DataGridViewControl
     Private m_scrollBars As SB = SB.AUTO
     Private m_showSortSymbols As Boolean = True
     Private m_sortOrder As String = String.Empty
-#End Region
-
-#Region "Public fields"
-#End Region
-
-#Region "Events"
 #End Region
 
 #Region "Properties"
