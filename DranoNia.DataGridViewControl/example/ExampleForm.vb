@@ -18,7 +18,7 @@ Public Class ExampleForm
         Grid.CheckBoxes = True
         Grid.ColumnAdd("NAME", "Name", 2000)
         Grid.ColumnAdd("CITY", "City", 1500)
-        Grid.ColumnAdd("AGE", "Age", 900, sortType:=1)
+        Grid.ColumnAdd("AGE", "Age", 900, sortType:=DataGridViewControlColumn.SORT_TYPE.NUMERIC)
         Grid.AddItem("Marco" & vbTab & "Rome" & vbTab & "41", key:="K1")
         Grid.AddItem("Anna" & vbTab & "Milan" & vbTab & "35", key:="K2")
         Grid.AddItem("Luca" & vbTab & "Turin" & vbTab & "28", key:="K3")

@@ -262,7 +262,7 @@ Partial Public Class DataGridViewControl
                 If Me.Columns("STP_Selected") Is Nothing Then
                     ' The width is 25 pixels expressed in twips; at 96 DPI, with 1440 twips per
                     ' inch, that is 375 twips.
-                    Me.ColumnAdd("STP_Selected", "", GlobalFunctions.PixelToTwips(25, Me), 4, True, 2, 4, -1, 0, 0)
+                    Me.ColumnAdd("STP_Selected", "", GlobalFunctions.PixelToTwips(25, Me), DataGridViewControlColumn.ALIGNMENT.DEFAULT, True, DataGridViewControlColumn.TYPE.CHECKBOX, DataGridViewControlColumn.ALIGNMENT.DEFAULT, -1, DataGridViewControlColumn.SORT_TYPE.TEXT, 0)
                 End If
             Else
                 If Me.Columns("STP_Selected") IsNot Nothing Then

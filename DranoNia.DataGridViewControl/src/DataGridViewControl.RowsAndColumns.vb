@@ -445,7 +445,7 @@ Partial Public Class DataGridViewControl
             ' Adds columns until m_columns.Count equals values.Count. For example, 3 values and 1
             ' column add 2 columns.
             While Not values.Count < m_columns.Count + 1
-                ColumnAdd("", "", -1, 4, True, 1, 4, -1, 0, Integer.MaxValue)
+                ColumnAdd("", "", -1, DataGridViewControlColumn.ALIGNMENT.DEFAULT, True, DataGridViewControlColumn.TYPE.TEXT, DataGridViewControlColumn.ALIGNMENT.DEFAULT, -1, DataGridViewControlColumn.SORT_TYPE.TEXT, Integer.MaxValue)
             End While
 
             If index = 0 Or dgvMain.Rows.Count < index Then
@@ -594,22 +594,22 @@ Partial Public Class DataGridViewControl
     ''' The Integer arguments are cast to the column enums. In Recordset mode columns are only added
     ''' while no recordset is set. insertAfter at Integer.MaxValue appends.
     ''' </summary>
-    Public Sub ColumnAdd(Optional ByVal key As String = "", Optional ByVal caption As String = "", Optional ByVal columnWidth As Integer = -1, Optional ByVal align As Integer = 4, Optional ByVal columnVisible As Boolean = True, Optional ByVal [type] As Integer = 1, Optional ByVal headAlign As Integer = 4, Optional ByVal imageIndex As Integer = -1, Optional ByVal sortType As Integer = 0, Optional ByVal insertAfter As Integer = Integer.MaxValue)
+    Public Sub ColumnAdd(Optional ByVal key As String = "", Optional ByVal caption As String = "", Optional ByVal columnWidth As Integer = -1, Optional ByVal align As Integer = DataGridViewControlColumn.ALIGNMENT.DEFAULT, Optional ByVal columnVisible As Boolean = True, Optional ByVal [type] As Integer = DataGridViewControlColumn.TYPE.TEXT, Optional ByVal headAlign As Integer = DataGridViewControlColumn.ALIGNMENT.DEFAULT, Optional ByVal imageIndex As Integer = -1, Optional ByVal sortType As Integer = DataGridViewControlColumn.SORT_TYPE.TEXT, Optional ByVal insertAfter As Integer = Integer.MaxValue)
         Try
             If (m_dataMode = Mode.Recordset AndAlso m_recordset Is Nothing) OrElse m_dataMode <> Mode.Recordset Then
                 m_columns.Add(New DataGridViewControlColumn(Me, m_columns.Count, key, caption, columnWidth, CType(align, DataGridViewControlColumn.ALIGNMENT), columnVisible, CType([type], DataGridViewControlColumn.TYPE), CType(headAlign, DataGridViewControlColumn.ALIGNMENT), imageIndex, CType(sortType, DataGridViewControlColumn.SORT_TYPE), If(insertAfter = Integer.MaxValue, m_columns.Count, insertAfter)))
 
                 If m_dataMode = Mode.List Then
                     If Not DataTable.Columns.Contains(key) Then
-                        ' sortType selects the DataTable type: 1 is Integer, 2 or 3 is Date, 4 is
-                        ' Double, and anything else is String. A key already in the table adds no
-                        ' second table column.
+                        ' sortType selects the DataTable type: NUMERIC is Integer, DATE or DATETIME
+                        ' is Date, CURRENCY is Double, and anything else is String. A key already in
+                        ' the table adds no second table column.
                         Select Case sortType
-                            Case 1
+                            Case DataGridViewControlColumn.SORT_TYPE.NUMERIC
                                 DataTable.Columns.Add(key, GetType(Integer))
-                            Case 2, 3
+                            Case DataGridViewControlColumn.SORT_TYPE.DATE, DataGridViewControlColumn.SORT_TYPE.DATETIME
                                 DataTable.Columns.Add(key, GetType(Date))
-                            Case 4
+                            Case DataGridViewControlColumn.SORT_TYPE.CURRENCY
                                 DataTable.Columns.Add(key, GetType(Double))
                             Case Else
                                 DataTable.Columns.Add(key, GetType(String))
