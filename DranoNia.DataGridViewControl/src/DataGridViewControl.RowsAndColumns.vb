@@ -657,7 +657,7 @@ Partial Public Class DataGridViewControl
         Dim key As Microsoft.Win32.RegistryKey = Nothing, subKey As Microsoft.Win32.RegistryKey = Nothing
 
         Try
-            key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("CLSID\\" & comType.GUID.ToString("B"), True)
+            key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey("CLSID\" & comType.GUID.ToString("B"), True)
 
             key.SetValue(Nothing, CONTROLNAME)
 
@@ -685,7 +685,7 @@ Partial Public Class DataGridViewControl
     Private Shared Sub COMUnregister(ByVal comType As Type)
         Try
             ' Removes the whole CLSID tree. Errors, such as the key being absent, are ignored.
-            Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\\" & comType.GUID.ToString("B"))
+            Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree("CLSID\" & comType.GUID.ToString("B"))
         Catch
         End Try
     End Sub
