@@ -286,7 +286,7 @@ Partial Public Class DataGridViewControl
 
         Try
             ''Exclude some keys
-            If keyCode = 16 Or keyCode = 17 Or keyCode = 18 Then
+            If keyCode = Keys.ShiftKey Or keyCode = Keys.ControlKey Or keyCode = Keys.Menu Then
                 Exit Sub
             End If
 
