@@ -35,7 +35,7 @@ Public Class DataGridViewEx
     ''' Conctructor
     ''' </summary>
     Public Sub New()
-        SetStyle(CType((ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.Opaque Or ControlStyles.DoubleBuffer), ControlStyles), True)
+        SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.Opaque Or ControlStyles.DoubleBuffer, True)
     End Sub
     
     Public Overrides Function AdjustColumnHeaderBorderStyle(dataGridViewAdvancedBorderStyleInput As DataGridViewAdvancedBorderStyle, dataGridViewAdvancedBorderStylePlaceholder As DataGridViewAdvancedBorderStyle, isFirstDisplayedColumn As Boolean, isLastVisibleColumn As Boolean) As DataGridViewAdvancedBorderStyle
