@@ -445,24 +445,24 @@ Partial Public Class DataGridViewControl
     ''' </summary>
     ''' <param name="index">Indice o nome della colonna.</param>
     Public Sub DoColumnScroll(index As Object) Implements _DataGridViewControl.DoColumnScroll
-        Dim retValue As Integer = -1
+        Dim target As Integer = -1
         Dim offset As Integer = 0
 
         Try
             ' Calcola l'indice della colonna.
             If index.GetType() Is GetType(String) Then
-                retValue = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = index)
+                target = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = index)
             Else
-                retValue = index - 1
+                target = index - 1
             End If
 
-            If Not retValue = -1 Then
+            If Not target = -1 Then
                 ' Calcola la posizione della colonna specificata.
-                retValue = m_columns(retValue).Position
+                target = m_columns(target).Position
 
                 ' Calcola l'offset con le colonne visibili che precedono la colonna specificata.
                 For Each column In m_columns
-                    If column.Position < retValue AndAlso column.Visible Then
+                    If column.Position < target AndAlso column.Visible Then
                         offset += GlobalFunctions.TwipsToPixel(column.Width, Me)
                     End If
                 Next
@@ -481,18 +481,18 @@ Partial Public Class DataGridViewControl
     ''' <param name="rowIndex">Indice della riga.</param>
     ''' <param name="columnIndex">Indice o nome della colonna.</param>
     Public Sub DoEdit(rowIndex As Integer, columnIndex As Object) Implements _DataGridViewControl.DoEdit
-        Dim retValue As Integer = -1
+        Dim column As Integer = -1
 
         Try
             ' Calcola l'indice della colonna.
             If columnIndex.GetType() Is GetType(String) Then
-                retValue = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = columnIndex)
+                column = m_columns.FindIndex(Function(c As DataGridViewControlColumn) c.Key = columnIndex)
             Else
-                retValue = columnIndex - 1
+                column = columnIndex - 1
             End If
 
             ' Seleziona la cella
-            dgvMain.CurrentCell = dgvMain.Rows(rowIndex - 1).Cells(retValue)
+            dgvMain.CurrentCell = dgvMain.Rows(rowIndex - 1).Cells(column)
 
             ' Entra in edit mode.
             dgvMain.BeginEdit(True)

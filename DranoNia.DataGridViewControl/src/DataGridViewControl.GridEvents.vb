@@ -116,7 +116,7 @@ Partial Public Class DataGridViewControl
     Private Sub dgvMain_CellValuePushed(sender As Object, e As DataGridViewCellValueEventArgs) Handles dgvMain.CellValuePushed
         Dim _cancel As Boolean = False
 
-        Dim _item As Object = Nothing, fields As Object = Nothing
+        Dim field As Object = Nothing, fields As Object = Nothing
         Dim _val As String = String.Empty, _valNew As Boolean = False
         Try
             'récupérer la valeur pour affecter le champ
@@ -130,7 +130,7 @@ Partial Public Class DataGridViewControl
                     ' A column past the last recordset field is never written back.
                     If e.ColumnIndex >= fields.Count Then Exit Sub
 
-                    _item = fields(e.ColumnIndex)
+                    field = fields(e.ColumnIndex)
 
                     Select Case m_recordsetType
                         Case RecordsetType.ADODB
@@ -138,7 +138,7 @@ Partial Public Class DataGridViewControl
                             If m_recordset.RecordCount <= e.RowIndex Then Exit Sub
 
                             m_recordset.AbsolutePosition = e.RowIndex + 1
-                            _item.Value = e.Value
+                            field.Value = e.Value
 
                         Case RecordsetType.DAO
                             If m_recordset.RecordCount <= e.RowIndex Then Exit Sub
@@ -147,7 +147,7 @@ Partial Public Class DataGridViewControl
                             ' DAO needs Edit before and Update after the assignment; ADODB takes
                             ' the assignment on the current record directly.
                             m_recordset.Edit()
-                            _item.Value = e.Value
+                            field.Value = e.Value
                             m_recordset.Update()
                         Case Else
                             Exit Sub
@@ -189,11 +189,11 @@ Partial Public Class DataGridViewControl
             End If
 
         Finally
-            If _item IsNot Nothing Then
+            If field IsNot Nothing Then
 
                 ' The Field and Fields wrappers are released even when the write fails.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_item)
-                _item = Nothing
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(field)
+                field = Nothing
             End If
             If fields IsNot Nothing Then
 
@@ -465,8 +465,6 @@ Partial Public Class DataGridViewControl
         End Try
     End Sub
     Private Sub dgvMain_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvMain.RowValidated
-        Dim _item As Object = Nothing, fields As Object = Nothing
-
         Try
 
             If m_newRowMode Then
@@ -485,16 +483,6 @@ Partial Public Class DataGridViewControl
             If Not m_blockEvents Then RaiseEvent ErrorAddNew(ex.HResult, ex.Message)
 
         Finally
-            If _item IsNot Nothing Then
-
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(_item)
-                _item = Nothing
-            End If
-            If fields IsNot Nothing Then
-
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(fields)
-                fields = Nothing
-            End If
             ' New-row mode is cleared even if ending the edit or the host's handler throws.
             m_newRowMode = False
         End Try

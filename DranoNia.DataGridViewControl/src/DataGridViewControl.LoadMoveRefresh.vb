@@ -6,7 +6,7 @@ Partial Public Class DataGridViewControl
     Private Sub GenerateColumns()
         Dim tmpField As Object = Nothing
         Dim tmpFields As Object = Nothing
-        Dim tmpInfoColumn As DataGridViewControlColumn = Nothing
+        Dim column As DataGridViewControlColumn = Nothing
 
         Try
             tmpFields = m_recordset.Fields
@@ -19,24 +19,24 @@ Partial Public Class DataGridViewControl
                     ' ColumnAdd refuses columns once a recordset is set, so the column for this
                     ' field is made here with ColumnAdd's defaults.
                     m_columns.Add(New DataGridViewControlColumn(Me, m_columns.Count, "", "", -1, DataGridViewControlColumn.ALIGNMENT.DEFAULT, True, DataGridViewControlColumn.TYPE.TEXT, DataGridViewControlColumn.ALIGNMENT.DEFAULT, -1, DataGridViewControlColumn.SORT_TYPE.TEXT, m_columns.Count))
-                    tmpInfoColumn = m_columns(m_columns.Count - 1)
+                    column = m_columns(m_columns.Count - 1)
                     ' Boolean fields become centred check box columns.
                     If (m_recordsetType = RecordsetType.DAO AndAlso tmpField.Type = DAO.DataTypeEnum.dbBoolean) Or
                         (m_recordsetType = RecordsetType.ADODB AndAlso tmpField.Type = ADODB.DataTypeEnum.adBoolean) Then
-                        tmpInfoColumn.ColType = DataGridViewControlColumn.TYPE.CHECKBOX
-                        tmpInfoColumn.Align = DataGridViewControlColumn.ALIGNMENT.CENTER
-                        tmpInfoColumn.HeadAlign = DataGridViewControlColumn.ALIGNMENT.CENTER
+                        column.ColType = DataGridViewControlColumn.TYPE.CHECKBOX
+                        column.Align = DataGridViewControlColumn.ALIGNMENT.CENTER
+                        column.HeadAlign = DataGridViewControlColumn.ALIGNMENT.CENTER
                     End If
                     ' Numeric fields of either library are aligned left.
                     If (m_recordsetType = RecordsetType.DAO AndAlso (tmpField.Type = DAO.DataTypeEnum.dbBigInt Or tmpField.Type = DAO.DataTypeEnum.dbByte Or tmpField.Type = DAO.DataTypeEnum.dbComplexByte Or tmpField.Type = DAO.DataTypeEnum.dbComplexDecimal Or tmpField.Type = DAO.DataTypeEnum.dbComplexDouble Or tmpField.Type = DAO.DataTypeEnum.dbComplexInteger Or tmpField.Type = DAO.DataTypeEnum.dbComplexLong Or tmpField.Type = DAO.DataTypeEnum.dbComplexSingle Or tmpField.Type = DAO.DataTypeEnum.dbCurrency Or tmpField.Type = DAO.DataTypeEnum.dbDecimal Or tmpField.Type = DAO.DataTypeEnum.dbDouble Or tmpField.Type = DAO.DataTypeEnum.dbFloat Or tmpField.Type = DAO.DataTypeEnum.dbInteger Or tmpField.Type = DAO.DataTypeEnum.dbLong Or tmpField.Type = DAO.DataTypeEnum.dbNumeric Or tmpField.Type = DAO.DataTypeEnum.dbSingle)) Or
                         (m_recordsetType = RecordsetType.ADODB AndAlso (tmpField.Type = ADODB.DataTypeEnum.adBigInt Or tmpField.Type = ADODB.DataTypeEnum.adCurrency Or tmpField.Type = ADODB.DataTypeEnum.adDecimal Or tmpField.Type = ADODB.DataTypeEnum.adDouble Or tmpField.Type = ADODB.DataTypeEnum.adInteger Or tmpField.Type = ADODB.DataTypeEnum.adNumeric Or tmpField.Type = ADODB.DataTypeEnum.adSingle Or tmpField.Type = ADODB.DataTypeEnum.adSmallInt Or tmpField.Type = ADODB.DataTypeEnum.adTinyInt Or tmpField.Type = ADODB.DataTypeEnum.adUnsignedBigInt Or tmpField.Type = ADODB.DataTypeEnum.adUnsignedInt Or tmpField.Type = ADODB.DataTypeEnum.adUnsignedTinyInt Or tmpField.Type = ADODB.DataTypeEnum.adVarNumeric)) Then
-                        tmpInfoColumn.Align = DataGridViewControlColumn.ALIGNMENT.LEFT
-                        tmpInfoColumn.HeadAlign = DataGridViewControlColumn.ALIGNMENT.LEFT
+                        column.Align = DataGridViewControlColumn.ALIGNMENT.LEFT
+                        column.HeadAlign = DataGridViewControlColumn.ALIGNMENT.LEFT
                     End If
 
-                    tmpInfoColumn.Position = fieldNum
-                    tmpInfoColumn.Caption = tmpField.Name
-                    tmpInfoColumn.Key = tmpField.Name
+                    column.Position = fieldNum
+                    column.Caption = tmpField.Name
+                    column.Key = tmpField.Name
 
                     ' Each field is released inside the loop so that only one COM reference is
                     ' held at a time. The Finally block releases the one still held if an error
@@ -226,31 +226,31 @@ Partial Public Class DataGridViewControl
     End Sub
 
     Public Sub ReadColumnWidth(appName As String, section As String, key As String, Optional iniFile As String = "")
-        Dim tmp As String = String.Empty
-        Dim tmpAVariableArray() As String = Nothing
-        Dim tmpWidth() As String = Nothing
+        Dim setting As String = String.Empty
+        Dim entries() As String = Nothing
+        Dim entryValues() As String = Nothing
 
         Try
             If String.IsNullOrEmpty(iniFile) Then
-                tmp = GetSetting(appName, section, key, String.Empty)
+                setting = GetSetting(appName, section, key, String.Empty)
             Else
-                tmp = GetSettingIni(iniFile, section, key)
+                setting = GetSettingIni(iniFile, section, key)
             End If
-            If Not String.IsNullOrEmpty(tmp) Then
+            If Not String.IsNullOrEmpty(setting) Then
                 ' The stored value holds one "width;visible;position" entry per column, separated
                 ' by "|". For example, "120;1;0|80;0;2" gives column 0 a width of 120, visible, at
                 ' position 0, and column 1 a width of 80, hidden, at position 2.
-                tmpAVariableArray = tmp.Split("|"c)
-                For counter As Integer = 0 To tmpAVariableArray.Length - 1
-                    If Not String.IsNullOrEmpty(tmpAVariableArray(counter)) Then
-                        tmpWidth = tmpAVariableArray(counter).Split(";"c)
+                entries = setting.Split("|"c)
+                For counter As Integer = 0 To entries.Length - 1
+                    If Not String.IsNullOrEmpty(entries(counter)) Then
+                        entryValues = entries(counter).Split(";"c)
                         ' Entries without exactly three parts, and entries past the last column,
                         ' are skipped. A value that is not a number stops the rest of the reading.
-                        If tmpWidth.Length = 3 Then
+                        If entryValues.Length = 3 Then
                             If counter < m_columns.Count Then
-                                m_columns(counter).Width = CInt(tmpWidth(0))
-                                m_columns(counter).Visible = CInt(tmpWidth(1)) = 1
-                                m_columns(counter).Position = CInt(tmpWidth(2))
+                                m_columns(counter).Width = CInt(entryValues(0))
+                                m_columns(counter).Visible = CInt(entryValues(1)) = 1
+                                m_columns(counter).Position = CInt(entryValues(2))
                             End If
                         End If
                     End If

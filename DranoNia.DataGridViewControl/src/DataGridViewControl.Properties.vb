@@ -666,11 +666,11 @@ Partial Public Class DataGridViewControl
         Set(Value As Integer)
             'Set the footer height and grow or shrink the footer grid by the same amount
             Try
-                Dim NewHeight As Integer = 0
+                Dim heightChange As Integer = 0
                 'Calculate the difference in height then set the new Footer height
-                NewHeight = Value - Me.dgvFooter.ColumnHeadersHeight
+                heightChange = Value - Me.dgvFooter.ColumnHeadersHeight
                 Me.dgvFooter.ColumnHeadersHeight = Value
-                Me.dgvFooter.Height += NewHeight
+                Me.dgvFooter.Height += heightChange
             Catch ex As Exception
                 Me.m_logger.[Error](ex)
             End Try
@@ -797,12 +797,9 @@ Partial Public Class DataGridViewControl
             Return GlobalFunctions.PixelToTwips(MyBase.Height, Me)
         End Get
         Set(Value As Integer)
-            Dim tempA As Integer = Me.Left
-            Dim tempB As Integer = Me.Top
-            Dim tempC As Integer = MyBase.Width
             ' Position and width are taken from the current bounds, so only the height changes in
             ' this call.
-            Me.UpdateBounds(tempA, tempB, tempC, GlobalFunctions.TwipsToPixel(Value, Me))
+            Me.UpdateBounds(Me.Left, Me.Top, MyBase.Width, GlobalFunctions.TwipsToPixel(Value, Me))
 
             ' With BoundsSpecified.Size the 0, 0 position is ignored and only width and height are
             ' applied.

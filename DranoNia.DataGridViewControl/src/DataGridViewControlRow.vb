@@ -67,7 +67,7 @@ Public Class DataGridViewControlRow
 
     Public Property CellBold(ByVal vKey As Object) As Boolean
         Get
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 ' The font is looked up in the cell style first, then the row default, then the
                 ' grid default. The found font is written into the cell's own style, so even a
@@ -78,14 +78,14 @@ Public Class DataGridViewControlRow
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                Return currSF.Bold
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                Return cellFont.Bold
             Else
                 Return False
             End If
         End Get
         Set(value As Boolean)
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -96,15 +96,15 @@ Public Class DataGridViewControlRow
                 ' Gives the cell its own copy of its style, so the font change reaches no other
                 ' cell that shares the old style object.
                 MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style = New DataGridViewCellStyle(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                currSF.Bold = value
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                cellFont.Bold = value
             End If
         End Set
     End Property
 
     Public Property CellFontName(ByVal vKey As Object) As String
         Get
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -112,14 +112,14 @@ Public Class DataGridViewControlRow
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                Return currSF.Name
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                Return cellFont.Name
             Else
                 Return String.Empty
             End If
         End Get
         Set(value As String)
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -128,8 +128,8 @@ Public Class DataGridViewControlRow
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
                 MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style = New DataGridViewCellStyle(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                currSF.Name = value
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                cellFont.Name = value
             End If
         End Set
     End Property
@@ -184,7 +184,7 @@ Public Class DataGridViewControlRow
 
     Public Property CellItalic(ByVal vKey As Object) As Boolean
         Get
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -192,14 +192,14 @@ Public Class DataGridViewControlRow
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                Return currSF.Italic
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                Return cellFont.Italic
             Else
                 Return False
             End If
         End Get
         Set(value As Boolean)
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -207,15 +207,15 @@ Public Class DataGridViewControlRow
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                currSF.Italic = value
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                cellFont.Italic = value
             End If
         End Set
     End Property
 
     Public Property CellStrikeThru(ByVal vKey As Object) As Boolean
         Get
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -223,14 +223,14 @@ Public Class DataGridViewControlRow
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                Return currSF.Strikethrough
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                Return cellFont.Strikethrough
             Else
                 Return False
             End If
         End Get
         Set(value As Boolean)
-            Dim currSF As DataGridViewControlFont = Nothing
+            Dim cellFont As DataGridViewControlFont = Nothing
             If Not GetCellIndex(vKey) = -1 Then
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DefaultCellStyle.Font
@@ -238,8 +238,8 @@ Public Class DataGridViewControlRow
                 If MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font Is Nothing Then
                     MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style.Font = MyClass.m_currentRow.DataGridView.DefaultCellStyle.Font
                 End If
-                currSF = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
-                currSF.Strikethrough = value
+                cellFont = New DataGridViewControlFont(MyClass.m_currentRow.Cells(GetCellIndex(vKey)).Style)
+                cellFont.Strikethrough = value
             End If
         End Set
     End Property
