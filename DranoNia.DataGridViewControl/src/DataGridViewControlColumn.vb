@@ -92,7 +92,6 @@ Public Class DataGridViewControlColumn
             End Try
         End Get
         Set(ByVal value As DataGridViewControlColumn.TYPE)
-            Dim oldIndex As Integer = -1
             Dim newColumn As DataGridViewColumn = Nothing
 
             Try
