@@ -196,7 +196,6 @@ namespace DranoNia.Logging
 					// FileMode.Create truncates an existing file to zero length.
 					using(FileStream fs = new FileStream(m_filePath, FileMode.Create, FileAccess.Write, FileShare.ReadWrite, 4096, true))
 					{
-						fs.Write(null, 0, 0);
 					}
 				}
 			}
