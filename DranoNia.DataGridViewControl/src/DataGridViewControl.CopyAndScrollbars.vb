@@ -281,7 +281,6 @@ Partial Public Class DataGridViewControl
     ''' <remarks></remarks>
     ''' --------------------------------------------------------------
     Public Sub SendKeys(ByVal keyCode As Integer, ByVal shift As Integer)
-        Dim e As MouseEventArgs = Nothing
         Dim strKey As String = String.Empty
 
         Try
